@@ -1,5 +1,5 @@
 <%@ Page Language="VB" AutoEventWireup="false"
-    CodeFile="DepartmentIssue.aspx.vb" Inherits="Store_DepartmentIssue" %>
+    CodeBehind="DepartmentIssue.aspx.vb" Inherits="Store_DepartmentIssue" %>
 
 <!DOCTYPE html PUBLIC "-//W3C//DTD XHTML 1.0 Transitional//EN" "http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd">
 <html xmlns="http://www.w3.org/1999/xhtml">

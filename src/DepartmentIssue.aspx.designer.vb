@@ -266,16 +266,4 @@ Partial Public Class Store_DepartmentIssue
             Return CType(Me.Context.Profile, Global.System.Web.Profile.DefaultProfile)
         End Get
     End Property
-
-    '''<summary>
-    '''ApplicationInstance property.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated property.
-    '''</remarks>
-    Protected ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
-        Get
-            Return CType(Me.Context.ApplicationInstance, Global.ASP.global_asax)
-        End Get
-    End Property
 End Class

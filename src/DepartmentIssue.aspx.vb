@@ -334,9 +334,9 @@ Partial Class Store_DepartmentIssue
         hdnmode.Value = ""
         hidRemovedMode.Value = ""
 
-        RptAddItems.DataSource = Nothing
+        RptAddItems.DataSource = New DataTable
         RptAddItems.DataBind()
-        RptBatchDet.DataSource = Nothing
+        RptBatchDet.DataSource = New DataTable
         RptBatchDet.DataBind()
 
         RptAllData.DataSource = Nothing

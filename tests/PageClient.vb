@@ -65,9 +65,16 @@ Public Class PageClient
         Return Form.Keys.Single(Function(k) k.StartsWith("RptAddItems$") AndAlso k.EndsWith("$txtMedName")).Replace("txtMedName", sId)
     End Function
 
+    ' The name of control sId in the row of the issue list (RptDepIssueDetails) that shows sIssueNo
+    Public Function IssueRow(sIssueNo As String, sId As String) As String
+        Dim m As Match = Regex.Match(Html, "id=""(RptDepIssueDetails_ctl\d+)_lblIssueNo(?:_\d+)?""[^>]*>" & sIssueNo & "<")
+        If Not m.Success Then Throw New Exception("The issue list does not show " & sIssueNo)
+        Return m.Groups(1).Value.Replace("_", "$") & "$" & sId
+    End Function
+
     ' Texts of the elements whose id ends in "_sId" (labels of repeater rows), in order
     Public Function Texts(sId As String) As List(Of String)
-        Return Regex.Matches(Html, "id=""[^""]*_" & sId & """[^>]*>([^<]*)<").Select(Function(m) m.Groups(1).Value.Trim()).ToList()
+        Return Regex.Matches(Html, "id=""[^""]*_" & sId & "(?:_\d+)?""[^>]*>([^<]*)<").Select(Function(m) m.Groups(1).Value.Trim()).ToList()
     End Function
 
     ' The messages that the answer's scripts show

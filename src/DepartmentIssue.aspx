@@ -189,6 +189,7 @@
                 <div class="bedshift_popup_rht">
                     <asp:Repeater ID="RptBatchDet" runat="server">
                         <HeaderTemplate>
+                            <table width="95%">
                             <tr style="background: #EBEBEB">
                                 <td style="width: 2%;">
                                 </td>

@@ -8,6 +8,14 @@ mkdir -p "$run/tmp" "$run/nginx"
 export TMPDIR=$run/tmp
 
 dotnet build src/App.vbproj -nologo -v quiet
+# the script libraries that the page's head names, from npm (see package.json and the README)
+[ -d node_modules ] || npm ci --no-audit --no-fund
+mkdir -p src/Script src/jqueryui/js src/jqueryui/css/cupertino
+cp node_modules/jquery/dist/jquery.min.js src/Script/jquery-1.4.1.min.js
+cp node_modules/jquery-validation/dist/jquery.validate.js src/Script/jquery.validate.js
+tail -n +2 node_modules/jquery-ui/jquery-ui.js > src/jqueryui/js/jquery-ui-1.10.0.min.js  # drops its require('jquery') line
+cp node_modules/jquery-ui/themes/cupertino/jquery-ui.css src/jqueryui/css/cupertino/jquery-ui-1.10.0.custom.css
+cp -r node_modules/jquery-ui/themes/cupertino/images src/jqueryui/css/cupertino/
 "$top/stop.sh" --site
 
 pgver=$(ls /etc/postgresql | sort -n | tail -n 1)

@@ -16,6 +16,66 @@
     <script language="javascript" src="../jqueryui/js/jquery-ui-1.10.0.min.js" type="text/javascript"></script>
     <script type="text/javascript">
         var outletCode = '<%= Session("OutletCode") %>';
+
+        function numOnly(e) {
+            var key = e.which || e.keyCode;
+            return key == 0 || key == 8 || (key >= 48 && key <= 57);
+        }
+        function ShowError(title, msg) {
+            $('#divMessage').html(msg).show().delay(6000).fadeOut('slow');
+        }
+        function CheckChange(chk) {
+            $('#BtnCalculate').click();
+        }
+        function OnInputPopulate() {
+            $('#BtnCalculate').click();
+        }
+        function ValidateBreakable() {
+            footer('txtLoose').prop('disabled', footer('hidbreakable').val() != 'Y');
+        }
+        // an input of the entry row, the repeater's footer
+        function footer(id) {
+            return $('input[name$="$txtMedName"]').closest('tr').find('input[name$="$' + id + '"]');
+        }
+        // autocomplete source from one of the page's lookup methods
+        function lookup(method, args) {
+            return function (request, response) {
+                $.ajax({ type: 'POST', url: 'DepartmentIssue.aspx/' + method, contentType: 'application/json; charset=utf-8',
+                    dataType: 'json', data: JSON.stringify($.extend({ term: request.term }, args)),
+                    success: function (r) { response($.map(r.d, function (row) { return $.extend({ label: row.Name, value: row.Name }, row); })); },
+                    error: function () { response([]); }
+                });
+            };
+        }
+        // binds the lookups again after each UpdatePanel postback, which renders the inputs anew
+        function pageLoad() {
+            $('#TxtOutlet').autocomplete({ minLength: 1, source: lookup('GetOutlets', {}),
+                select: function (e, ui) { $('#hidOutletCode').val(ui.item.Code); }
+            });
+            footer('txtMedName').autocomplete({ minLength: 1, source: lookup('GetMedicines', { outlet: outletCode }),
+                select: function (e, ui) {
+                    var m = ui.item;
+                    footer('hidMedCode').val(m.Code);
+                    footer('hidQoh').val(m.Qoh);
+                    footer('hidStockable').val(m.Stockable);
+                    footer('hidAmount').val(m.Amount);
+                    footer('hidbreakable').val(m.Breakable);
+                    footer('hidbreakableQty').val(m.BreakableQty);
+                    footer('hidBatchRqd').val(m.BatchRqd);
+                    footer('TxtQty').focus();
+                }
+            });
+        }
+        $(document).on('change', 'input[name$="$TxtQty"]', function () {
+            $('#btndummy').click();
+        });
+        $(document).on('change', 'input[name$="$txtLoose"]', function () {
+            $('input[name$="$chksel"]:checked').first().closest('tr').find('input[name$="$TxtBLoose"]').val(this.value);
+            $('#BtnCalculate').click();
+        });
+        $(document).on('click', '#CloseButton', function () {
+            window.close();
+        });
     </script>
 </head>
 <body>

@@ -1071,4 +1071,19 @@ Partial Class Store_DepartmentIssue
         End Try
     End Sub
 
+    'Page methods for the lookups of the page's script: rows as name/value pairs
+    Private Shared Function ToLookup(ByVal dt As DataTable) As List(Of Dictionary(Of String, Object))
+        Return dt.AsEnumerable().Select(Function(dr) dt.Columns.Cast(Of DataColumn)().ToDictionary(Function(dc) dc.ColumnName, Function(dc) dr(dc))).ToList()
+    End Function
+
+    <System.Web.Services.WebMethod()>
+    Public Shared Function GetOutlets(ByVal term As String) As List(Of Dictionary(Of String, Object))
+        Return ToLookup(New DepartmentIssueBLL().GetOutlets(term))
+    End Function
+
+    <System.Web.Services.WebMethod()>
+    Public Shared Function GetMedicines(ByVal outlet As String, ByVal term As String) As List(Of Dictionary(Of String, Object))
+        Return ToLookup(New DepartmentIssueBLL().GetMedicines(outlet, term))
+    End Function
+
 End Class

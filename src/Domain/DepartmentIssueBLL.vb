@@ -120,6 +120,21 @@ Namespace Cylaza.Mediware.CAS.Domain
                             New NpgsqlParameter("no", sIssueNo), New NpgsqlParameter("ou", sOutlet), New NpgsqlParameter("req", sReqNo))
         End Function
 
+        'Outlets whose name holds the term, for the outlet lookup
+        Public Function GetOutlets(ByVal sTerm As String) As DataTable
+            Return GetTable("SELECT ou_code AS ""Code"", ou_name AS ""Name"" FROM outlet WHERE ou_name ILIKE '%' || @term || '%' ORDER BY ou_name",
+                            New NpgsqlParameter("term", sTerm))
+        End Function
+
+        'Medicines that the outlet holds in stock whose name holds the term, for the medicine lookup
+        Public Function GetMedicines(ByVal sOutlet As String, ByVal sTerm As String) As DataTable
+            Return GetTable("SELECT m.it_code AS ""Code"", m.it_name AS ""Name"", sum(b.itn_qty) AS ""Qoh"", m.mcc_stockable AS ""Stockable"", " &
+                            "max(b.itn_mrp) AS ""Amount"", m.mcc_breakable AS ""Breakable"", m.mcn_breakableqty AS ""BreakableQty"", m.mcc_batchrqd AS ""BatchRqd"" " &
+                            "FROM medicine m JOIN batch b ON b.it_code = m.it_code AND b.ou_code = @ou AND b.itn_qty > 0 " &
+                            "WHERE m.it_name ILIKE '%' || @term || '%' GROUP BY m.it_code ORDER BY m.it_name",
+                            New NpgsqlParameter("ou", sOutlet), New NpgsqlParameter("term", sTerm))
+        End Function
+
         'Puts the issue's quantities back on their batches and removes the issue; False when there was none to remove
         Public Function DeleteDepartmentIssue(ByVal objIssue As DepartmentIssueDto) As Boolean
             Using con As NpgsqlConnection = OpenConnection(), tran As NpgsqlTransaction = con.BeginTransaction(),

@@ -13,6 +13,15 @@ Public Class JobTests
         Return page.Form.Where(Function(f) f.Key.StartsWith("RptBatchDet$") AndAlso f.Key.EndsWith("$" & sId)).Select(Function(f) f.Value).ToList()
     End Function
 
+    ' A page with two lines added: 50 of a medicine with batches of 40 and 60, and 5 of one with a batch of 30
+    Private Shared Function PageWithTwoLines() As (Page As PageClient, Med1 As String, Med2 As String)
+        Dim sMed1 As String = NewMedicine(40, 60), sMed2 As String = NewMedicine(30)
+        Dim page As PageClient = PageClient.Open()
+        AddLine(page, sMed1, 50)
+        AddLine(page, sMed2, 5)
+        Return (page, sMed1, sMed2)
+    End Function
+
     <Fact>
     Public Sub BatchDetailsSpreadTheQuantityOverTheBatchesEarliestExpiryFirst()
         Dim sMed As String = NewMedicine(40, 60)
@@ -53,13 +62,11 @@ Public Class JobTests
 
     <Fact>
     Public Sub AddingLinesAddsTheirAmountsToTheTotal()
-        Dim sMed1 As String = NewMedicine(40, 60), sMed2 As String = NewMedicine(30)
-        Dim page As PageClient = PageClient.Open()
-        AddLine(page, sMed1, 50)
-        Assert.Equal("571.000", page.Form("TxtAmount"))
-        AddLine(page, sMed2, 5)
+        Dim lines = PageWithTwoLines(), page As PageClient = lines.Page
+        ' 448 + 123 (the batch amounts, whole) + 56
         Assert.Equal("627.000", page.Form("TxtAmount"))
-        Assert.Equal("50", page.Form(page.RowName("hdnQty", "hidMedCode", sMed1)))
+        Assert.Equal("50", page.Form(page.RowName("hdnQty", "hidMedCode", lines.Med1)))
+        Assert.Equal("5", page.Form(page.RowName("hdnQty", "hidMedCode", lines.Med2)))
         Assert.Equal("", page.Form(page.Footer("hidMedCode")))
         Assert.Empty(page.Texts("LblBBatchCode"))
     End Sub
@@ -80,12 +87,9 @@ Public Class JobTests
 
     <Fact>
     Public Sub EditingALineBringsBackItsTickedBatchesAndAddsItAgain()
-        Dim sMed1 As String = NewMedicine(40, 60), sMed2 As String = NewMedicine(30)
-        Dim page As PageClient = PageClient.Open()
-        AddLine(page, sMed1, 50)
-        AddLine(page, sMed2, 5)
-        page.Press(page.RowName("imgEdit", "hidMedCode", sMed1), True)
-        Assert.Equal(sMed1, page.Form(page.Footer("hidMedCode")))
+        Dim lines = PageWithTwoLines(), page As PageClient = lines.Page
+        page.Press(page.RowName("imgEdit", "hidMedCode", lines.Med1), True)
+        Assert.Equal(lines.Med1, page.Form(page.Footer("hidMedCode")))
         Assert.Equal("50", page.Form(page.Footer("TxtQty")))
         Assert.Contains("OnInputPopulate();", page.Html)
 
@@ -101,13 +105,10 @@ Public Class JobTests
 
     <Fact>
     Public Sub DeletingALineTakesItsAmountOffTheTotal()
-        Dim sMed1 As String = NewMedicine(40, 60), sMed2 As String = NewMedicine(30)
-        Dim page As PageClient = PageClient.Open()
-        AddLine(page, sMed1, 50)
-        AddLine(page, sMed2, 5)
-        page.Press(page.RowName("ImgDelete", "hidMedCode", sMed1), True)
+        Dim lines = PageWithTwoLines(), page As PageClient = lines.Page
+        page.Press(page.RowName("ImgDelete", "hidMedCode", lines.Med1), True)
         Assert.Equal("56.000", page.Form("TxtAmount"))
-        Assert.DoesNotContain(sMed1, page.Form.Values)
+        Assert.DoesNotContain(lines.Med1, page.Form.Values)
     End Sub
 
     <Fact>

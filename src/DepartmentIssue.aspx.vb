@@ -796,12 +796,7 @@ Partial Class Store_DepartmentIssue
                     CType(.FindControl("hidBatchRqd"), HtmlInputHidden).Value = ""
                 End With
 
-                Dim dtBatch As DataTable
-                dtBatch = ViewState("BatchTable")
-                Dim dtClone As DataTable = dtBatch.Clone
-
-                RptBatchDet.DataSource = dtClone
-                RptBatchDet.DataBind()
+                FillBatchRepeater()
 
                 hdnmode.Value = ""
                 hidBatchEdit.Value = ""

@@ -115,6 +115,7 @@ Public Class JobTests
     Public Sub ClearingTheEntryRowEmptiesItAndTheBatches()
         Dim sMed As String = NewMedicine(40, 60)
         Dim page As PageClient = PageClient.Open()
+        page.Press(page.Footer("ImgClear"), True)
         Choose(page, sMed, 50)
         page.Press(page.Footer("ImgClear"), True)
         Assert.Equal("", page.Form(page.Footer("hidMedCode")))

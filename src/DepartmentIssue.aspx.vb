@@ -903,6 +903,7 @@ Partial Class Store_DepartmentIssue
     Protected Sub btnview_Click(sender As Object, e As EventArgs) Handles btnview.Click
         RptDepIssueDetails.Visible = True
         BtnSave.Enabled = True
+        FillIssueNo()
         ClearControls()
     End Sub
 

@@ -190,6 +190,11 @@ Public Class JobTests
         Assert.Equal(3, Checked(page).Count)
         Assert.Equal({"10", "40", "5"}, BatchValues(page, "TxtBQty").Order())
         Assert.Matches("name=""BtnSave""[^>]*disabled=""disabled""", page.Html)
+
+        ' back to the list: Save is on again, for a new issue under a new number
+        page.Press("btnview")
+        Assert.DoesNotMatch("name=""BtnSave""[^>]*disabled=""disabled""", page.Html)
+        Assert.NotEqual(saved.IssueNo, page.Form("TxtIssueNo"))
     End Sub
 
     <Fact>

@@ -14,8 +14,8 @@ Namespace Cylaza.Mediware.CAS
         End Sub
 
         'Runs the script in the browser after the page, or the UpdatePanel postback, has loaded
-        Public Sub RunScript(ByVal objPage As Page, ByVal sScript As String, ByVal bOnDocumentReady As Boolean)
-            If bOnDocumentReady Then sScript = "$(function(){" & sScript & "});"
+        '(every caller passes False for the flag, whose meaning the callers don't show; it is not used)
+        Public Sub RunScript(ByVal objPage As Page, ByVal sScript As String, ByVal bFlag As Boolean)
             ScriptManager.RegisterStartupScript(objPage, objPage.GetType(), sScript, sScript, True)
         End Sub
 

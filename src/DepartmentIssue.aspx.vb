@@ -730,7 +730,7 @@ Partial Class Store_DepartmentIssue
                     Next
                 End With
 
-                Dim ViewVal As New DataView(_DtChildtab)
+                Dim ViewVal As New DataView(_DtChildtab, "MedCode='" & sMedCode & "'", "", DataViewRowState.CurrentRows)
                 Dim arrTotQty() As DataRow = ViewVal.ToTable(False, "Qty").Select
                 Dim TotalQty As Double = Convert.ToDouble(arrTotQty.Sum(Function(row) CInt(row.Field(Of String)("Qty"))))
 

@@ -72,17 +72,24 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub ABlankOrRepeatedMedicineIsNotAdded()
-        Dim sMed As String = NewMedicine(30)
+    Public Sub ABlankRepeatedOrShortLineIsNotAdded()
+        Dim sMed As String = NewMedicine(30), sMed2 As String = NewMedicine(40, 60)
         Dim page As PageClient = PageClient.Open()
         page.Press(page.Footer("imgAdd"), True)
         Assert.Contains("Medicine Name Cannot be blank", page.Messages())
 
-        AddLine(page, sMed, 5)
+        AddLine(page, sMed, 10)
         AddLine(page, sMed, 6)
         Assert.Contains("Medicine Already added", page.Messages())
-        Assert.Equal("5", page.Form(page.RowName("hdnQty", "hidMedCode", sMed)))
-        Assert.Equal("56.000", page.Form("TxtAmount"))
+        Assert.Equal("10", page.Form(page.RowName("hdnQty", "hidMedCode", sMed)))
+        Assert.Equal("112.000", page.Form("TxtAmount"))
+
+        ' 50 asked, the ticked batch holds 40: the other line's 10 does not make up the difference
+        Choose(page, sMed2, 50)
+        page.Form.Remove("RptBatchDet$ctl02$chksel")
+        page.Press(page.Footer("imgAdd"), True)
+        Assert.Contains("Quantity Mismatch", page.Messages())
+        Assert.Equal("112.000", page.Form("TxtAmount"))
     End Sub
 
     <Fact>

@@ -165,6 +165,7 @@ Partial Class Store_DepartmentIssue
                     ShowMessage("Data Not Saved")
                 End If
             ElseIf hidRemovedMode.Value = "R" Then
+                Dim IsDelete As Boolean = False
                 With RptDepIssueDetails
                     For j = 0 To RptDepIssueDetails.Items.Count - 1
                         Dim hidissueremoved As HtmlInputHidden = CType(.Items(j).FindControl("hiditemremoved"), HtmlInputHidden)
@@ -175,12 +176,11 @@ Partial Class Store_DepartmentIssue
                             objIssueDto.Imc_Slno = CType(.Items(j).FindControl("lblReqNo"), Label).Text
                             objIssueDto.IMC_OUCODE = DirectCast(.Items(j).FindControl("hdnDepCode"), HtmlInputHidden).Value
                             objIssueDto.UserCode = Session("UserCode").ToString
-
+                            IsDelete = objIssueSveBll.DeleteDepartmentIssue(objIssueDto) Or IsDelete
                         End If
 
                     Next
                 End With
-                Dim IsDelete As Boolean = objIssueSveBll.DeleteDepartmentIssue(objIssueDto)
                 If IsDelete = True Then
                     ShowMessage("Data Removed Successfully")
                     FillMasterRepeater()

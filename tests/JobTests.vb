@@ -205,16 +205,20 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub RemovingAnIssuePutsTheStockBackAndDropsItFromTheList()
+    Public Sub RemovingIssuesPutsTheStockBackAndDropsThemFromTheList()
         Dim sMed As String = NewMedicine(40, 60)
-        Dim saved = SaveIssue("ICU", sMed, 50)
+        Dim first = SaveIssue("ICU", sMed, 50)
+        Dim saved = SaveIssue("OT", sMed, 10)
         Dim page As PageClient = saved.Page
         page.Press("btnview")
+        page.Press(page.IssueRow(first.IssueNo, "imgDelete"), True)
         page.Press(page.IssueRow(saved.IssueNo, "imgDelete"), True)
         page.Press("BtnSave")
         Assert.Contains("Data Removed Successfully", page.Messages())
         Assert.Equal({40, 60}, Stock(sMed))
+        Assert.Equal(0, IssueCount(first.IssueNo))
         Assert.Equal(0, IssueCount(saved.IssueNo))
+        Assert.DoesNotContain(first.IssueNo, page.Texts("lblIssueNo"))
         Assert.DoesNotContain(saved.IssueNo, page.Texts("lblIssueNo"))
         ' a removed issue's number is not given again
         Assert.NotEqual(saved.IssueNo, page.Form("TxtIssueNo"))

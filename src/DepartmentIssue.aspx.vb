@@ -1044,7 +1044,7 @@ Partial Class Store_DepartmentIssue
                         Dim sloose As String = CType(.Items(j).FindControl("TxtBLoose"), HtmlInputText).Value
                         If sloose <> "" Then
                             If dbAmount <> 0 Then
-                                Dim AmntPerUnit As Double = (dbAmount / iBrkDefQty) * sloose
+                                Dim AmntPerUnit As Double = ((dblMrp + dlbSlapTax) / iBrkDefQty) * sloose
                                 dbAmount = dbAmount + AmntPerUnit
                             Else
                                 Dim AmntPerUnit As Double = (dblMrp / iBrkDefQty) * sloose

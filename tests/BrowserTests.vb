@@ -39,7 +39,7 @@ Public Class BrowserTests
             driver.FindElements(By.CssSelector("input[name$='$chksel']"))(1).Click()
             wait.Until(Function(d) amounts()(1) = "123")
             footer("txtLoose").SendKeys("5" & Keys.Tab)
-            wait.Until(Function(d) amounts()(0) = "672")
+            wait.Until(Function(d) amounts()(0) = "454")
 
             footer("imgAdd").Click()
             wait.Until(Function(d) d.FindElement(By.Id("TxtAmount")).GetAttribute("value") <> "0.000")

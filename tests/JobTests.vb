@@ -53,11 +53,11 @@ Public Class JobTests
         page.Press("BtnCalculate")
         Assert.Equal({"448", "0.000"}, BatchValues(page, "TxtBAmount"))
 
-        ' 5 loose units of a 10-unit pack add half the batch line's amount: 448 + 448 / 10 x 5
+        ' 5 loose units of a 10-unit pack add half a pack's price to the 40 packs: 448 + 11.2 / 10 x 5, whole
         page.Form(page.Footer("txtLoose")) = "5"
         page.Form("RptBatchDet$ctl01$TxtBLoose") = "5"
         page.Press("BtnCalculate")
-        Assert.Equal({"672", "0.000"}, BatchValues(page, "TxtBAmount"))
+        Assert.Equal({"454", "0.000"}, BatchValues(page, "TxtBAmount"))
     End Sub
 
     <Fact>

@@ -455,7 +455,7 @@ Partial Class Store_DepartmentIssue
                     Dim dblSlapTax As Double = Convert.ToDouble(CDbl(dr1("ITN_MRP").ToString) * CDbl(dr1("TXN_SALPER").ToString) / 100)
                     Dim dblAmount As Double = 0
                     If Loose = "" Then
-                        dblAmount = Convert.ToDouble(CDbl(Qty) * CDbl(dr1("ITN_MRP").ToString) + dblSlapTax)
+                        dblAmount = Convert.ToDouble(CDbl(Qty) * (CDbl(dr1("ITN_MRP").ToString) + dblSlapTax))
                         dr("BMrp") = dr1("ITN_MRP").ToString
                         dr("BAmount") = FormatNumber(dblAmount, 3)
                         CType(RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0).FindControl("txtLoose"), HtmlInputText).Focus()

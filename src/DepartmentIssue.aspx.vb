@@ -474,7 +474,7 @@ Partial Class Store_DepartmentIssue
             RptBatchDet.DataBind()
 
             'Checking Batch Qty and Actual Qty
-            dblbatchqty = dtBatch.Compute("SUM(ITN_QTY)", "")
+            If dtBatch.Rows.Count > 0 Then dblbatchqty = dtBatch.Compute("SUM(ITN_QTY)", "")
             Me.ViewState("BatchTable") = DtChildtab
 
             If Convert.ToDouble(Qty) > Convert.ToDouble(dblbatchqty) Then

@@ -193,6 +193,7 @@ Partial Class Store_DepartmentIssue
 
         Catch ex As Exception
             _genFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message & " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
+            ShowMessage("Data Not Saved")
         End Try
     End Sub
 

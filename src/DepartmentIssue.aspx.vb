@@ -855,12 +855,12 @@ Partial Class Store_DepartmentIssue
 
                 Dim ViewVal As DataRow() = _Childtab.Select("MedCode='" & dr2("MedCode").ToString & "'", "")
 
-                Dim TotalQty As Double = Convert.ToDouble(ViewVal.Sum(Function(row) CInt(row.Field(Of String)("Mrp"))))
+                Dim TotalAmount As Double = Convert.ToDouble(ViewVal.Sum(Function(row) CInt(row.Field(Of String)("Mrp"))))
                 For Each dr3 As DataRow In ViewVal
                     _Childtab.Rows.Remove(dr3)
                 Next
 
-                TxtAmount.Value = FormatNumber(Convert.ToDouble(TxtAmount.Value) - TotalQty, 3)
+                TxtAmount.Value = FormatNumber(Convert.ToDouble(TxtAmount.Value) - TotalAmount, 3)
                 HidMastAmount.Value = TxtAmount.Value
                 RptAllData.DataSource = _Childtab
                 RptAllData.DataBind()
@@ -994,16 +994,16 @@ Partial Class Store_DepartmentIssue
                     dtbatch.Rows.Add(dr1)
                 Next
 
-                Dim sStr As String = ""
+                Dim sMedCode As String = ""
 
                 With RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0)
-                    sStr = CType(.FindControl("hidMedCode"), HtmlInputHidden).Value
+                    sMedCode = CType(.FindControl("hidMedCode"), HtmlInputHidden).Value
                 End With
 
-                Dim rowsbatch As DataRow() = dtbatch.Select("MedCode='" & sStr & "'", "")
+                Dim rowsbatch As DataRow() = dtbatch.Select("MedCode='" & sMedCode & "'", "")
                 RptBatchDet.DataSource = rowsbatch
                 RptBatchDet.DataBind()
-                Dim rows As DataRow() = dtRpt.Select("MedCode='" & sStr & "'", "")
+                Dim rows As DataRow() = dtRpt.Select("MedCode='" & sMedCode & "'", "")
                 For Each Row As DataRow In rows
                     With RptBatchDet
                         For j As Integer = 0 To RptBatchDet.Items.Count - 1
@@ -1045,11 +1045,11 @@ Partial Class Store_DepartmentIssue
                         Dim sloose As String = CType(.Items(j).FindControl("TxtBLoose"), HtmlInputText).Value
                         If sloose <> "" Then
                             If dbAmount <> 0 Then
-                                Dim AmntPerUnit As Double = ((dblMrp + dlbSlapTax) / iBrkDefQty) * sloose
-                                dbAmount = dbAmount + AmntPerUnit
+                                Dim LooseAmount As Double = ((dblMrp + dlbSlapTax) / iBrkDefQty) * sloose
+                                dbAmount = dbAmount + LooseAmount
                             Else
-                                Dim AmntPerUnit As Double = (dblMrp / iBrkDefQty) * sloose
-                                dbAmount = dbAmount + Math.Round(AmntPerUnit, 0)
+                                Dim LooseAmount As Double = (dblMrp / iBrkDefQty) * sloose
+                                dbAmount = dbAmount + Math.Round(LooseAmount, 0)
                             End If
                         End If
                         CType(.Items(j).FindControl("LblBAmount"), Label).Text = FormatNumber(dbAmount, 3)

@@ -416,7 +416,7 @@ Partial Class Store_DepartmentIssue
                 dtBatch = objdsin.GeBatchDetailsForMedicine(MedCode, Session("OutletCode").ToString)
                 For Each dr1 As DataRow In dtBatch.Rows
                     dr = DtChildtab.NewRow
-                    dr("MedCode") = MedCode.ToString()
+                    dr("MedCode") = MedCode
                     dr("BatchCode") = dr1("ITC_BATCHNO").ToString
                     dr("BExpDate") = dr1("ITD_EXPDATE").ToString
                     dr("BQty") = Qty
@@ -424,9 +424,9 @@ Partial Class Store_DepartmentIssue
                     dr("BPurType") = dr1("ITC_PURTYPE").ToString
                     dr("BMrpType") = dr1("ITC_MRPTYPE").ToString
                     dr("BStrip") = dr1("ITN_STRIP").ToString
-                    dr("BStockable") = Stockable.ToString
-                    dr("BBatchRod") = BatchRod.ToString
-                    dr("BQoH") = Qoh.ToString
+                    dr("BStockable") = Stockable
+                    dr("BBatchRod") = BatchRod
+                    dr("BQoH") = Qoh
                     dr("BSUCode") = dr1("SU_CODE").ToString
                     dr("BItnPack") = dr1("ITN_PACK").ToString
                     dr("BTxCode") = dr1("TX_CODE").ToString
@@ -453,10 +453,10 @@ Partial Class Store_DepartmentIssue
                             dr("BType") = "Pack"
                     End Select
 
-                    Dim dblSlapTax As Double = Convert.ToDouble(CDbl(dr1("ITN_MRP").ToString) * CDbl(dr1("TXN_SALPER").ToString) / 100)
+                    Dim dblSlapTax As Double = CDbl(dr1("ITN_MRP").ToString) * CDbl(dr1("TXN_SALPER").ToString) / 100
                     Dim dblAmount As Double = 0
                     If Loose = "" Then
-                        dblAmount = Convert.ToDouble(CDbl(Qty) * (CDbl(dr1("ITN_MRP").ToString) + dblSlapTax))
+                        dblAmount = CDbl(Qty) * (CDbl(dr1("ITN_MRP").ToString) + dblSlapTax)
                         dr("BMrp") = dr1("ITN_MRP").ToString
                         dr("BAmount") = FormatNumber(dblAmount, 3)
                         CType(RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0).FindControl("txtLoose"), HtmlInputText).Focus()
@@ -478,7 +478,7 @@ Partial Class Store_DepartmentIssue
             If dtBatch.Rows.Count > 0 Then dblbatchqty = dtBatch.Compute("SUM(ITN_QTY)", "")
             Me.ViewState("BatchTable") = DtChildtab
 
-            If Convert.ToDouble(Qty) > Convert.ToDouble(dblbatchqty) Then
+            If Convert.ToDouble(Qty) > dblbatchqty Then
                 ShowMessage("Stock Not Available")
                 CType(RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0).FindControl("TxtQty"), HtmlInputText).Value = ""
                 CType(RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0).FindControl("TxtQty"), HtmlInputText).Focus()
@@ -733,7 +733,7 @@ Partial Class Store_DepartmentIssue
 
                 Dim ViewVal As New DataView(_DtChildtab, "MedCode='" & sMedCode & "'", "", DataViewRowState.CurrentRows)
                 Dim arrTotQty() As DataRow = ViewVal.ToTable(False, "Qty").Select
-                Dim TotalQty As Double = Convert.ToDouble(arrTotQty.Sum(Function(row) CInt(row.Field(Of String)("Qty"))))
+                Dim TotalQty As Double = arrTotQty.Sum(Function(row) CInt(row.Field(Of String)("Qty")))
 
                 With RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0)
                     If CType(.FindControl("TxtQty"), HtmlInputText).Value > TotalQty Then
@@ -744,7 +744,7 @@ Partial Class Store_DepartmentIssue
                 Dim amtview As New DataView(_DtChildtab)
 
                 Dim arrTotAmount() As DataRow = amtview.ToTable(False, "Mrp").Select
-                Dim TotalAmount As Double = Convert.ToDouble(arrTotAmount.Sum(Function(row) CInt(row.Field(Of String)("Mrp"))))
+                Dim TotalAmount As Double = arrTotAmount.Sum(Function(row) CInt(row.Field(Of String)("Mrp")))
 
                 TxtAmount.Value = FormatNumber(TotalAmount, 3)
 
@@ -855,7 +855,7 @@ Partial Class Store_DepartmentIssue
 
                 Dim ViewVal As DataRow() = _Childtab.Select("MedCode='" & dr2("MedCode").ToString & "'", "")
 
-                Dim TotalAmount As Double = Convert.ToDouble(ViewVal.Sum(Function(row) CInt(row.Field(Of String)("Mrp"))))
+                Dim TotalAmount As Double = ViewVal.Sum(Function(row) CInt(row.Field(Of String)("Mrp")))
                 For Each dr3 As DataRow In ViewVal
                     _Childtab.Rows.Remove(dr3)
                 Next

@@ -18,8 +18,7 @@ Partial Class Store_DepartmentIssue
     Private Sub FillIssueNo()
         Dim objIssue As New DepartmentIssueBLL
         Try
-            Dim currentOutlet As String = ""
-            currentOutlet = Session("OutletCode").ToString()
+            Dim currentOutlet As String = Session("OutletCode").ToString()
 
             _DocNo = objIssue.GenerateIssueNo(currentOutlet)
             TxtIssueNo.Value = _DocNo
@@ -220,7 +219,6 @@ Partial Class Store_DepartmentIssue
     End Function
 
     Private Sub ShowMessage(ByVal sMessage As String, Optional bAutoHide As Boolean = True)
-        Dim objGen As New GenFunction
         Dim sScript As String
         If sMessage = "" Then
             sScript = "$('#divMessage').html('').hide();"
@@ -231,7 +229,7 @@ Partial Class Store_DepartmentIssue
                 sScript += "$('#divMessage').delay(6000).fadeOut('slow');"
             End If
         End If
-        objGen.RunScript(Me, sScript, False)
+        _genFun.RunScript(Me, sScript, False)
     End Sub
 
     'Fill MasterDetails
@@ -257,8 +255,8 @@ Partial Class Store_DepartmentIssue
     'Edit Function.
     Private Sub FillData(ReqNo As String, Imno As String)
         Dim objisu As New Domain.DepartmentIssueBLL
-        Dim dtMaster As New DataTable
-        Dim dtchildEdit As New DataTable
+        Dim dtMaster As DataTable
+        Dim dtchildEdit As DataTable
         Dim CurrentOutlet As String = Session("OutletCode").ToString
         'Get The Master Details
         dtMaster = objisu.GetMasterData(CurrentOutlet, Imno)
@@ -399,8 +397,7 @@ Partial Class Store_DepartmentIssue
         DtChildtab.Columns.Add("BItcSlno")
         DtChildtab.Columns.Add("BActLoose")
 
-        Dim BatchView As New DataTable
-        BatchView = DtChildtab.Clone
+        Dim BatchView As DataTable = DtChildtab.Clone
 
         MedCode = CType(RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0).FindControl("hidMedCode"), HtmlInputHidden).Value
         Qty = CType(RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0).FindControl("TxtQty"), HtmlInputText).Value
@@ -557,7 +554,6 @@ Partial Class Store_DepartmentIssue
 
         Dim iSlno As Integer = 0
         Dim sMedCode As String = ""
-        Dim _genFun As New GenFunction
 
         Select Case e.CommandName
 
@@ -693,7 +689,6 @@ Partial Class Store_DepartmentIssue
                 With RptBatchDet
                     Dim cbsel As HtmlInputCheckBox
                     For i = 0 To RptBatchDet.Items.Count - 1
-                        cbsel = New HtmlInputCheckBox
                         cbsel = CType(.Items(i).FindControl("chksel"), HtmlInputCheckBox)
                         If cbsel.Checked Then
                             drnew = _DtChildtab.NewRow
@@ -806,8 +801,7 @@ Partial Class Store_DepartmentIssue
                 hdnmode.Value = "D"
 
                 Dim drNew1 As DataRow
-                Dim dtchilddup As New DataTable
-                dtchilddup = dt.Clone()
+                Dim dtchilddup As DataTable = dt.Clone()
 
                 With RptAddItems
                     dt.Clear()
@@ -912,8 +906,7 @@ Partial Class Store_DepartmentIssue
         Try
             If hidBatchEdit.Value = "T" Then
                 Dim dr1 As DataRow
-                Dim dtBatchView As DataTable
-                dtBatchView = ViewState("BatchTable")
+                Dim dtBatchView As DataTable = ViewState("BatchTable")
                 'Rebinding of the  DtChildtab Table.
                 FillChildRepeater()
                 Dim dtRpt As DataTable = _DtChildtab.Clone

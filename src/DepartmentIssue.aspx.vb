@@ -333,10 +333,7 @@ Partial Class Store_DepartmentIssue
         hdnmode.Value = ""
         hidRemovedMode.Value = ""
 
-        RptAddItems.DataSource = New DataTable
-        RptAddItems.DataBind()
-        RptBatchDet.DataSource = New DataTable
-        RptBatchDet.DataBind()
+        FillRepeater()
 
         RptAllData.DataSource = Nothing
         RptAllData.DataBind()
